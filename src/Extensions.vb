@@ -6,6 +6,7 @@ Public Module Extensions
     ''' <summary>
     ''' Prüft, ob Value in aString enthalten ist, wahlweise mit oder ohne Beachtung der Groß-/Kleinschreibung.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Contains(aString As String, Value As String, CaseSensitive As Boolean) As Boolean
         ' An empty search value is always found; Nothing counts as an empty string in these
         ' comparisons.

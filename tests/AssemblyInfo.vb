@@ -1,0 +1,2 @@
+' WinForms under Mono runs one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
