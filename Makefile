@@ -1,3 +1,5 @@
-# Builds the library and the tests, then runs the tests (WinForms needs an X display: xvfb-run -a make).
+# Builds the stand-ins in stubs/, the library and the tests, then runs the tests with the stand-ins loaded
+# (WinForms needs an X display: xvfb-run -a make).
 test:
-	dotnet test tests
+	$(MAKE) -C stubs
+	LD_PRELOAD=$(CURDIR)/stubs/libptymodem.so dotnet test tests
