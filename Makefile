@@ -2,4 +2,4 @@
 # (WinForms needs an X display: xvfb-run -a make).
 test:
 	$(MAKE) -C stubs
-	LD_PRELOAD=$(CURDIR)/stubs/libptymodem.so dotnet test tests
+	LD_PRELOAD=$(CURDIR)/stubs/libptymodem.so LD_LIBRARY_PATH=$(CURDIR)/stubs dotnet test tests
