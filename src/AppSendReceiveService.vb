@@ -20,7 +20,7 @@ Public Class AppSendReceiveService
     ''' message.
     ''' </summary>
     Private ReadOnly mMessageID As Integer
-    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal LpClassName As String, ByVal LpWindowName As String) As IntPtr
+    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<MarshalAs(UnmanagedType.LPStr)> ByVal LpClassName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal LpWindowName As String) As IntPtr
     Private Declare Function PostMessage Lib "user32.dll" Alias "PostMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
     Public Sub New(Optional MessageID As Integer = DefaultMessageID)
