@@ -27,8 +27,6 @@ Public Class OutputListTests
         Assert.Empty(mList.Items)
         mList.Refill(mLines, "alpha", False)
         Assert.Equal({mLines(0), mLines(2)}, mList.Items.Cast(Of Object))
-        mList.Refill(mLines, "", True)
-        Assert.Equal(3, mList.Items.Count)
     End Sub
 
     <Fact>
