@@ -26,6 +26,10 @@ Public Class TerminalForm
         ClientSize = New Size(560, 360)
         ' The receiver stays hidden: creating its handle is enough for other programs to post to it.
         Dim ReceiverWindow As IntPtr = mReceiver.Handle
+    End Sub
+
+    ' The port opens once the window has its handle, which BeginInvoke in CommPort_DataReceived needs.
+    Private Sub TerminalForm_Load(sender As Object, e As EventArgs) Handles Me.Load
         AddHandler CommPort.Instance.DataReceived, AddressOf CommPort_DataReceived
         Try
             CommPort.Instance.Open()
