@@ -114,12 +114,15 @@ Public Class CommPort
                 Try
                     ' Blocks until at least one byte arrives or the timeout passes.
                     Dim NumBytes As Integer = mSerialPort.Read(ReadBuffer, 0, mSerialPort.ReadBufferSize)
+                    ' No bytes without a timeout means the device is gone (Mono returns 0 after a hangup).
+                    If NumBytes = 0 Then Throw New IO.IOException(String.Format("{0} getrennt", mSerialPort.PortName))
                     ' Bytes are decoded with the system ANSI code page.
                     Dim allText As String = Text.Encoding.Default.GetString(ReadBuffer, 0, NumBytes)
                     RaiseEvent DataReceived(allText)
                 Catch Ex As System.TimeoutException
                 Catch Ex As System.IO.IOException
-                    ' After an I/O error the loop keeps running.
+                    ' After an I/O error the reader stops; Close and Open start it again.
+                    mKeepReading = False
                     RaiseEvent StateChanged(Me.IsOpen, CommPort.StatusChangedCause.ConnectionAborted, Ex)
                 End Try
             Else

@@ -121,6 +121,17 @@ Public Class CommPortTests
     End Sub
 
     <Fact>
+    Public Sub AVanishedDeviceAbortsTheReaderOnce()
+        Using Vanishing As New PtyPair
+            VbTermieSettings.Port.PortName = Vanishing.PortEnd
+            CommPort.Instance.Open()
+        End Using
+        Thread.Sleep(500)
+        Assert.Equal({Tuple.Create(True, CommPort.StatusChangedCause.ConnectionOpened),
+                      Tuple.Create(True, CommPort.StatusChangedCause.ConnectionAborted)}, mStates.ToArray)
+    End Sub
+
+    <Fact>
     Public Sub OpenOnAMissingPortThrows()
         VbTermieSettings.Port.PortName = mPair.PortEnd & "-missing"
         Dim Ex As VbTermieOpenFailedException = Assert.Throws(Of VbTermieOpenFailedException)(Sub() CommPort.Instance.Open())
