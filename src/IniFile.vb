@@ -46,8 +46,8 @@ Public Class IniFile
         GetPrivateProfileString(Section, Key, _
                                 [Default].ToString, stringValue, _
                                 255, FilePath)
-        ' Throws if the stored text is not a whole number, even though a default was supplied.
-        ReadValue = Integer.Parse(stringValue.ToString())
+        ' A stored text that is not a whole number gives the default too.
+        If Not Integer.TryParse(stringValue.ToString(), ReadValue) Then ReadValue = [Default]
     End Function
 
     Public Function ReadValue(ByVal Section As String, ByVal Key As String, _

@@ -63,7 +63,9 @@ Partial Public Class OutputList
             If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
                 drawTextColor = Color.Black
             End If
-            e.Graphics.DrawString(drawLine.Str, e.Font, New SolidBrush(drawTextColor), e.Bounds, StringFormat.GenericDefault)
+            Using drawBrush As New SolidBrush(drawTextColor)
+                e.Graphics.DrawString(drawLine.Str, e.Font, drawBrush, e.Bounds, StringFormat.GenericDefault)
+            End Using
         End If
         e.DrawFocusRectangle()
     End Sub

@@ -105,6 +105,7 @@ Partial Public Class SingleBitInput
         End Get
         Set(value As ForeColorValues)
             mColor = value
+            SelectImage()
         End Set
     End Property
 

@@ -37,7 +37,7 @@ Public Class IniFileTests
     <Fact>
     Public Sub AStoredTextIsNoNumber()
         mIni.WriteValue("Port", "BaudRate", "schnell")
-        Assert.Throws(Of FormatException)(Function() mIni.ReadValue("Port", "BaudRate", 9600))
+        Assert.Equal(9600, mIni.ReadValue("Port", "BaudRate", 9600))
     End Sub
 
 End Class
