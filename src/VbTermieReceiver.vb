@@ -16,7 +16,7 @@ Public Class VbTermieReceiver
     ''' Created along with the form, so it exists before the window handle starts receiving
     ''' messages.
     ''' </summary>
-    Private WithEvents mReceiver As AppSendReceiveService = New AppSendReceiveService(1024)
+    Private WithEvents mReceiver As AppSendReceiveService = New AppSendReceiveService(AppSendReceiveService.DefaultMessageID)
 
     'Overrides the WndProc to process message sent to this window
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)

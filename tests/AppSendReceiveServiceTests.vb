@@ -2,7 +2,7 @@ Public Class AppSendReceiveServiceTests
     Implements IDisposable
 
     Private ReadOnly mReceiver As New VbTermieReceiver
-    Private ReadOnly mSender As New AppSendReceiveService(1024)
+    Private ReadOnly mSender As New AppSendReceiveService(AppSendReceiveService.DefaultMessageID)
 
     Public Sub New()
         ' The receiver is never shown, as a host keeps it hidden; reading Handle creates its window.
@@ -42,8 +42,8 @@ Public Class AppSendReceiveServiceTests
 
     <Fact>
     Public Sub HandleWindowMsgTakesOnlyItsOwnMessageID()
-        Assert.False(mSender.HandleWindowMsg(Message.Create(IntPtr.Zero, 1025, New IntPtr(1), New IntPtr(65))))
-        Assert.True(mSender.HandleWindowMsg(Message.Create(IntPtr.Zero, 1024, New IntPtr(1), New IntPtr(65))))
+        Assert.False(mSender.HandleWindowMsg(Message.Create(IntPtr.Zero, AppSendReceiveService.DefaultMessageID + 1, New IntPtr(1), New IntPtr(65))))
+        Assert.True(mSender.HandleWindowMsg(Message.Create(IntPtr.Zero, AppSendReceiveService.DefaultMessageID, New IntPtr(1), New IntPtr(65))))
     End Sub
 
 End Class
