@@ -16,7 +16,7 @@ Partial Class OutputList
         'ContextMenuItemCopy
         '
         mContextMenuItemCopy.Name = "ContextMenuItemCopy"
-        mContextMenuItemCopy.ShortcutKeys = CType((Keys.Control Or Keys.C), Keys)
+        mContextMenuItemCopy.ShortcutKeys = Keys.Control Or Keys.C
         mContextMenuItemCopy.Size = New System.Drawing.Size(197, 22)
         mContextMenuItemCopy.Text = "Kopieren"
         '
@@ -29,7 +29,7 @@ Partial Class OutputList
         'ContextMenuItemSelectAll
         '
         mContextMenuItemSelectAll.Name = "ContextMenuItemSelectAll"
-        mContextMenuItemSelectAll.ShortcutKeys = CType((Keys.Control Or Keys.A), Keys)
+        mContextMenuItemSelectAll.ShortcutKeys = Keys.Control Or Keys.A
         mContextMenuItemSelectAll.Size = New System.Drawing.Size(197, 22)
         mContextMenuItemSelectAll.Text = "Alle auswählen"
         '

@@ -114,10 +114,10 @@ Partial Public Class OutputList
                 selectedOutput(i) = CType(Items(i), Line).Str
                 ' One trailing LF is removed, then one trailing CR, so "abc" plus CRLF becomes
                 ' "abc" and the join below adds no blank lines.
-                If selectedOutput(i).EndsWith(ChrW(10)) Then
+                If selectedOutput(i).EndsWith(vbLf) Then
                     selectedOutput(i) = selectedOutput(i).Substring(0, selectedOutput(i).Length - 1)
                 End If
-                If selectedOutput(i).EndsWith(ChrW(13)) Then
+                If selectedOutput(i).EndsWith(vbCr) Then
                     selectedOutput(i) = selectedOutput(i).Substring(0, selectedOutput(i).Length - 1)
                 End If
             Next i
@@ -133,10 +133,10 @@ Partial Public Class OutputList
             Dim selectedOutput(count - 1) As String
             For i As Integer = 0 To count - 1
                 selectedOutput(i) = CType(SelectedItems(i), Line).Str
-                If selectedOutput(i).EndsWith(ChrW(10)) Then
+                If selectedOutput(i).EndsWith(vbLf) Then
                     selectedOutput(i) = selectedOutput(i).Substring(0, selectedOutput(i).Length - 1)
                 End If
-                If selectedOutput(i).EndsWith(ChrW(13)) Then
+                If selectedOutput(i).EndsWith(vbCr) Then
                     selectedOutput(i) = selectedOutput(i).Substring(0, selectedOutput(i).Length - 1)
                 End If
             Next
