@@ -90,11 +90,11 @@ Public Class CommPort
     ''' </summary>
     Public Function GetConnectionString() As String
         ' Example: "COM3: 9600 bps, 8N1, no handshake".
-        Dim P As String = mSerialPort.Parity.ToString.Substring(0, 1)
-        Dim H As String = mSerialPort.Handshake.ToString
-        If mSerialPort.Handshake = Handshake.None Then H = "no handshake"
+        Dim ParityLetter As String = mSerialPort.Parity.ToString.Substring(0, 1)
+        Dim HandshakeText As String = mSerialPort.Handshake.ToString
+        If mSerialPort.Handshake = Handshake.None Then HandshakeText = "no handshake"
         Return String.Format("{0}: {1} bps, {2}{3}{4}, {5}", mSerialPort.PortName, mSerialPort.BaudRate, mSerialPort.DataBits,
-                             P, CInt(mSerialPort.StopBits), H)
+                             ParityLetter, CInt(mSerialPort.StopBits), HandshakeText)
     End Function
 
     ''' <summary>
@@ -149,11 +149,11 @@ Public Class CommPort
         End Select
         ' Each character becomes one byte of its code; a code above 255 makes CByte throw an
         ' OverflowException before anything is written.
-        Dim B(0 To Data.Length - 1) As Byte
+        Dim SendBuffer(0 To Data.Length - 1) As Byte
         For I As Integer = 0 To Data.Length - 1
-            B(I) = CByte(AscW(Data(I)))
+            SendBuffer(I) = CByte(AscW(Data(I)))
         Next
-        mSerialPort.Write(B, 0, Data.Length)
+        mSerialPort.Write(SendBuffer, 0, Data.Length)
     End Sub
 
     Private Sub StartReading()
