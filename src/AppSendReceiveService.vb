@@ -38,11 +38,9 @@ Public Class AppSendReceiveService
     ''' </summary>
     Public Shared Function WindowExists(WindowTitle As String) As Boolean
         If WindowTitle Is Nothing OrElse WindowTitle.Length = 0 Then Return False
-        Dim hWnd As IntPtr
         ' With no class name, FindWindow matches on the title alone; a zero handle means no
         ' top-level window has that title.
-        hWnd = FindWindow(Nothing, WindowTitle)
-        Return CInt(hWnd) <> 0
+        Return CInt(FindWindow(Nothing, WindowTitle)) <> 0
     End Function
 
     ''' <summary>
@@ -91,9 +89,8 @@ Public Class AppSendReceiveService
         If Message.Length = 0 Then
             Throw New ArgumentNullException("Message", "Die Nachricht ist leer (Empty).")
         End If
-        Dim Hwnd As Integer
         ' Only the first window found with this title receives the text.
-        Hwnd = CInt(FindWindow(Nothing, WindowTitle))
+        Dim Hwnd As Integer = CInt(FindWindow(Nothing, WindowTitle))
         If Hwnd = 0 Then
             Throw New Management.Instrumentation.InstanceNotFoundException("Fenster " & WindowTitle & " nicht gefunden.")
         End If
